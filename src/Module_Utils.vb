@@ -13,6 +13,22 @@ Module Module_Utils
     ''' </summary>
     Dim PopulationData As New Dictionary(Of String, Single)
 
+    ''' <summary>
+    ''' Numbers are written with a decimal point, the way Val reads them back.
+    ''' </summary>
+    Friend GCI As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+
+    ''' <summary>
+    ''' Off while the combos are filled from code, so that their handlers do nothing.
+    ''' </summary>
+    Friend EventsAreEnabled As Boolean = False
+
+    ''' <summary>
+    ''' Base address asked in place of https://raw.githubusercontent.com. Empty: the addresses stay
+    ''' as written. Kept in EldaDor.ini.
+    ''' </summary>
+    Friend DataServer As String = ""
+
 #Region "String Utils"
 
     ' Se nella stringa trova delle stringhe di testo racchiuse da quote
@@ -58,6 +74,70 @@ Module Module_Utils
         ' Every trailing LF goes, not just the last one.
         Return str.TrimEnd(TrimCharsLineFeed)
     End Function
+
+#End Region
+
+#Region "Application"
+
+    ' Titolo e versione del programma, letti dall'assembly
+    Friend Function AppTitleAndVersion(ByVal ShowBuildAndRevision As Boolean) As String
+        Dim v As Version = My.Application.Info.Version
+        If ShowBuildAndRevision Then Return My.Application.Info.Title & " " & v.ToString
+        Return My.Application.Info.Title & " " & v.ToString(2)
+    End Function
+
+    ' Permette ai download https di usare TLS 1.2
+    Friend Sub SetSecurityControlType()
+        Net.ServicePointManager.SecurityProtocol = Net.ServicePointManager.SecurityProtocol Or Net.SecurityProtocolType.Tls12
+    End Sub
+
+    ' Scarica il testo di un file, "" se il download non riesce
+    Friend Function DownloadStringFromURL(ByVal url As String) As String
+        If DataServer <> "" Then url = url.Replace("https://raw.githubusercontent.com", DataServer.TrimEnd("/"c))
+        Try
+            Using wc As New Net.WebClient
+                wc.Encoding = Text.Encoding.UTF8
+                Return wc.DownloadString(url)
+            End Using
+        Catch
+            Return ""
+        End Try
+    End Function
+
+    ' Legge le scelte dell'utente, una riga Key=Value ciascuna.
+    ' File o chiave mancanti lasciano il valore com'è.
+    Friend Sub Load_INI()
+        Dim fileName = Application.StartupPath & "\" & "EldaDor.ini"
+        If Not My.Computer.FileSystem.FileExists(fileName) Then Return
+        Dim lines() As String = IO.File.ReadAllLines(fileName)
+        For Each line In lines
+            Dim i As Integer = line.IndexOf("="c)
+            If i < 1 Then Continue For
+            Dim value As String = line.Substring(i + 1)
+            Select Case line.Substring(0, i)
+                Case "SelectedDataOrigin" : [Enum].TryParse(value, Form1.SelectedDataOrigin)
+                Case "SelectedRegion" : Form1.SelectedRegion = value
+                Case "SelectedProvincia" : Form1.SelectedProvincia = value
+                Case "SelectedDataType" : Form1.SelectedDataType = value
+                Case "DisabledNations" : Form1.DisabledNations = New List(Of String)(value.Split({","c}, StringSplitOptions.RemoveEmptyEntries))
+                Case "DisabledItalianRegions" : Form1.DisabledItalianRegions = New List(Of String)(value.Split({","c}, StringSplitOptions.RemoveEmptyEntries))
+                Case "DataServer" : DataServer = value
+            End Select
+        Next
+    End Sub
+
+    ' Salva le scelte dell'utente accanto al programma
+    Friend Sub Save_INI()
+        Dim fileName = Application.StartupPath & "\" & "EldaDor.ini"
+        IO.File.WriteAllLines(fileName, {
+            "SelectedDataOrigin=" & Form1.SelectedDataOrigin.ToString,
+            "SelectedRegion=" & Form1.SelectedRegion,
+            "SelectedProvincia=" & Form1.SelectedProvincia,
+            "SelectedDataType=" & Form1.SelectedDataType,
+            "DisabledNations=" & String.Join(",", Form1.DisabledNations),
+            "DisabledItalianRegions=" & String.Join(",", Form1.DisabledItalianRegions),
+            "DataServer=" & DataServer})
+    End Sub
 
 #End Region
 
