@@ -1,0 +1,63 @@
+''' <summary>
+''' Runs the program as a user starts it: the stand-in data server on a free port of this machine,
+''' EldaDor.ini beside the program pointing DataServer at it, and Form1's default instance shown on
+''' one thread with a message loop. Every test works on the form through Run, on that thread.
+''' </summary>
+Friend Class Ui
+    Friend Shared ReadOnly Address As String
+    Friend Shared ReadOnly Files As Dictionary(Of String, String)
+    Friend Shared ReadOnly IniFile As String = Application.StartupPath & "\EldaDor.ini"
+    Private Shared Host As Control
+
+    Shared Sub New()
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        ' The threads below get locals: a Shared field would make them wait for this constructor.
+        Dim serverAddress As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, Net.IPEndPoint).Port & "/"
+        probe.Stop()
+        Address = serverAddress
+        Dim server As New Threading.Thread(Sub() RawFileServer.RawFileServer.Serve(serverAddress)) With {.IsBackground = True}
+        server.Start()
+        Files = RawFileServer.RawFileServer.Files()
+        Dim ready As New Threading.ManualResetEvent(False)
+        Dim loopHost As Control = Nothing
+        Dim loopThread As New Threading.Thread(
+            Sub()
+                loopHost = New Control
+                loopHost.CreateControl()
+                ready.Set()
+                Application.Run()
+            End Sub) With {.IsBackground = True}
+        loopThread.SetApartmentState(Threading.ApartmentState.STA)
+        loopThread.Start()
+        ready.WaitOne()
+        Host = loopHost
+        ' Beside the program is beside the test host here; the file goes once the form has read it.
+        IO.File.WriteAllText(IniFile, "DataServer=" & Address & vbCrLf)
+        Run(Sub() EldaDor.My.MyProject.Forms.Form1.Show())
+        IO.File.Delete(IniFile)
+    End Sub
+
+    Friend Shared Sub Run(action As Action)
+        Dim failure As Exception = Nothing
+        Host.Invoke(Sub()
+                        Try
+                            action()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub)
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    Friend Shared ReadOnly Property Form As Form1
+        Get
+            Return EldaDor.My.MyProject.Forms.Form1
+        End Get
+    End Property
+
+    ''' <summary>The stand-in's file whose path ends with name, split into lines.</summary>
+    Friend Shared Function Lines(name As String) As String()
+        Return Split(Files.First(Function(f) f.Key.EndsWith(name)).Value, vbCrLf)
+    End Function
+End Class
