@@ -1184,7 +1184,7 @@ Public Class Form1
         Dim Perc As Double
         Dim varPerc As Double
 
-        For i As Integer = 5 To nwordcur.Length - 1
+        For i As Integer = 4 To nwordcur.Length - 1
             ' The date comes from the Confirmed header at the same index, so all three global
             ' files must share their column layout.
             d = LinesGlobalConfirmed(0).Split(",")(i)
@@ -1500,9 +1500,9 @@ Public Class Form1
         Dim d As String = LinesGlobalConfirmed(0)
         Dim s() As String = d.Split(","c)
         ' Clamps the offset using the header's field count. For example, with 300 fields the
-        ' offset cannot go below -274. Data rows are indexed from their own end, so they must have
-        ' as many fields as the header.
-        If ChartDayInteger < -s.Length + 26 Then ChartDayInteger = -s.Length + 26 : ChartDay = ChartDayInteger
+        ' offset cannot go below -273, so the oldest trace day still has its week before. Data
+        ' rows are indexed from their own end, so they must have as many fields as the header.
+        If ChartDayInteger < -s.Length + 27 Then ChartDayInteger = -s.Length + 27 : ChartDay = ChartDayInteger
         d = s(s.Length - 1)
         Dim da As Date = ConvertToDate(d).AddDays(ChartDayInteger)
         Chart1.DayCaption = da.ToString("dd MMM yyyy")

@@ -56,8 +56,25 @@ Friend Class Ui
         End Get
     End Property
 
-    ''' <summary>The stand-in's file whose path ends with name, split into lines.</summary>
-    Friend Shared Function Lines(name As String) As String()
-        Return Split(Files.First(Function(f) f.Key.EndsWith(name)).Value, vbCrLf)
+    ''' <summary>The stand-in's file whose path ends with name, one array of fields a row.</summary>
+    Friend Shared Function Csv(name As String) As List(Of String())
+        Dim rows As New List(Of String())
+        Using parser As New FileIO.TextFieldParser(New IO.StringReader(Files.First(Function(f) f.Key.EndsWith(name)).Value))
+            parser.SetDelimiters(",")
+            Do Until parser.EndOfData
+                rows.Add(parser.ReadFields())
+            Loop
+        End Using
+        Return rows
+    End Function
+
+    ''' <summary>Raises a control's event the way a user's action does.</summary>
+    Friend Shared Sub Raise(target As Control, onEvent As String, e As EventArgs)
+        GetType(Control).GetMethod(onEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
+    End Sub
+
+    ''' <summary>The list's lines, without the empty one after the last.</summary>
+    Friend Shared Function ListLines() As String()
+        Return Form.txt_DataList.Lines.Where(Function(l) l <> "").ToArray
     End Function
 End Class
