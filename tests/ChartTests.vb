@@ -28,13 +28,18 @@ Public Class ChartTests
             Dim c = Total(conf, it.RegionName, back)
             Dim perThousand = 1000 * c / Abitanti(it.RegionName)
             Dim deathsPercent = 100 * Total(deaths, it.RegionName, back) / c
-            Dim weekly = 100 * (c / Total(conf, it.RegionName, back + 7) - 1)
-            Select Case origin
-                Case 1 : Near(perThousand, it.ValueX) : Near(deathsPercent, it.ValueY)
-                Case 2 : Near(perThousand, it.ValueX) : Near(weekly, it.ValueY)
-                Case 3 : Near(deathsPercent, it.ValueX) : Near(weekly, it.ValueY)
-            End Select
+            CheckPoint(origin, it, perThousand, deathsPercent, 100 * (c / Total(conf, it.RegionName, back + 7) - 1))
         Next
+    End Sub
+
+    ' Cases and deaths, cases and increments, deaths and increments: the same for nations (origins
+    ' 1 to 3) and regions (7 to 9).
+    Private Shared Sub CheckPoint(origin As Integer, it As ChartArray.Item, perThousand As Double, deathsPercent As Double, weekly As Double)
+        Select Case (origin - 1) Mod 6
+            Case 0 : Near(perThousand, it.ValueX) : Near(deathsPercent, it.ValueY)
+            Case 1 : Near(perThousand, it.ValueX) : Near(weekly, it.ValueY)
+            Case 2 : Near(deathsPercent, it.ValueX) : Near(weekly, it.ValueY)
+        End Select
     End Sub
 
     <Fact>
@@ -73,12 +78,7 @@ Public Class ChartTests
                            Dim c As Double = lastDay(r)(casi)
                            Dim perThousand = 1000 * c / Abitanti(lastDay(r)(3))
                            Dim deathsPercent = 100 * CDbl(lastDay(r)(morti)) / c
-                           Dim weekly = 100 * (c / CDbl(weekBefore(r)(casi)) - 1)
-                           Select Case origin
-                               Case 7 : Near(perThousand, it.ValueX) : Near(deathsPercent, it.ValueY)
-                               Case 8 : Near(perThousand, it.ValueX) : Near(weekly, it.ValueY)
-                               Case 9 : Near(deathsPercent, it.ValueX) : Near(weekly, it.ValueY)
-                           End Select
+                           CheckPoint(origin, it, perThousand, deathsPercent, 100 * (c / CDbl(weekBefore(r)(casi)) - 1))
                        Next
                    Next
                End Sub)

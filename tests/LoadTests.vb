@@ -6,6 +6,7 @@ Public Class LoadTests
         Dim nations = Ui.Csv("confirmed_global.csv").Skip(1).Select(Function(r) r(1).Replace(",", " ")).Distinct
         Ui.Run(Sub()
                    Dim f = Ui.Form
+                   Assert.StartsWith("EldaDor 1.0", f.Text)
                    f.cmb_DataOrigin.SelectedIndex = 0
                    Assert.Equal({"Nations", "Confirmed and Deaths", "Confirmed and Incr", "Deaths and Increments", "Italia", "Regioni",
                                  "Province", "Casi e Decessi", "Casi e Incrementi", "Decessi e Incrementi"}, f.cmb_DataOrigin.Items.Cast(Of String))

@@ -19,6 +19,18 @@ Friend Class Ui
         Dim server As New Threading.Thread(Sub() RawFileServer.RawFileServer.Serve(serverAddress)) With {.IsBackground = True}
         server.Start()
         Files = RawFileServer.RawFileServer.Files()
+        ' The form downloads as it loads, so the server must be listening first.
+        For attempt = 1 To 300
+            Try
+                Using New Net.WebClient().OpenRead(serverAddress)
+                End Using
+            Catch ex As Net.WebException When ex.Response Is Nothing
+                Threading.Thread.Sleep(100)
+                Continue For
+            Catch ex As Net.WebException
+            End Try
+            Exit For
+        Next
         Dim ready As New Threading.ManualResetEvent(False)
         Dim loopHost As Control = Nothing
         Dim loopThread As New Threading.Thread(
