@@ -10,11 +10,8 @@ Friend Class Ui
     Private Shared Host As Control
 
     Shared Sub New()
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
         ' The threads below get locals: a Shared field would make them wait for this constructor.
-        Dim serverAddress As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, Net.IPEndPoint).Port & "/"
-        probe.Stop()
+        Dim serverAddress As String = "http://127.0.0.1:" & FreePort() & "/"
         Address = serverAddress
         Dim server As New Threading.Thread(Sub() RawFileServer.RawFileServer.Serve(serverAddress)) With {.IsBackground = True}
         server.Start()
@@ -49,6 +46,14 @@ Friend Class Ui
         Run(Sub() EldaDor.My.MyProject.Forms.Form1.Show())
         IO.File.Delete(IniFile)
     End Sub
+
+    ''' <summary>A port of this machine where nothing listens.</summary>
+    Friend Shared Function FreePort() As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        FreePort = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+    End Function
 
     Friend Shared Sub Run(action As Action)
         Dim failure As Exception = Nothing

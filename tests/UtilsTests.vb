@@ -59,10 +59,7 @@ Public Class UtilsTests
             DataServer = Ui.Address
             Assert.Equal(Ui.Files(path), DownloadStringFromURL("https://raw.githubusercontent.com" & path))
             Assert.Equal("", DownloadStringFromURL("https://raw.githubusercontent.com/missing.csv"))
-            Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-            probe.Start()
-            DataServer = "http://127.0.0.1:" & CType(probe.LocalEndpoint, Net.IPEndPoint).Port
-            probe.Stop()
+            DataServer = "http://127.0.0.1:" & Ui.FreePort()
             Assert.Equal("", DownloadStringFromURL("https://raw.githubusercontent.com" & path))
         Finally
             DataServer = Ui.Address
