@@ -256,7 +256,7 @@ Public Class Chart
     wpix = PB_ChartGraph.Image.Width
     Dim Height As Integer = hpix - BorderUp - BorderDown
     Dim Width As Integer = wpix - BorderLeft - BorderRight
-    If hpix < 1 Or wpix < 1 Then Exit Sub
+    If hpix < 1 Or wpix < 1 Then g.Dispose() : Exit Sub
 
     '=== Borders ===
     g.FillRectangle(Brush_Back, BorderLeft, BorderUp, Width, Height)
@@ -284,7 +284,8 @@ Public Class Chart
         Dim b As Integer = item.TraceDay * 6
         ' Older trails get darker, 6 steps per day. Color.FromArgb throws for negative components,
         ' so the blue part stays valid only for TraceDay up to 13.
-        Dim brushTraces As Brush = New SolidBrush(Color.FromArgb(255, 120 - b, 80 - b))
+        Dim traceBrush As New SolidBrush(Color.FromArgb(255, 120 - b, 80 - b))
+        Dim brushTraces As Brush = traceBrush
         Dim brushNames As Brush = Brush_Names
         Dim brushDots As Brush = Brush_Dots
         If SelectedRegion <> "" AndAlso item.RegionName <> SelectedRegion Then
@@ -300,8 +301,10 @@ Public Class Chart
         Else
           g.FillEllipse(brushTraces, X - 3, Y - 3, 7, 7)
         End If
+        traceBrush.Dispose()
       End If
     Next
+    g.Dispose()
 
     ' Drawing into the Image does not repaint the PictureBox, so it is invalidated here.
     PB_ChartGraph.Invalidate()
@@ -406,9 +409,9 @@ Public Class Chart
     End If
 
     Dim F As Single
-    ' Starts at the power of ten nearest Xmin. For example, Xmin 0.3 gives K = 0.1, and lines
-    ' below Xmin are skipped by the bounds test.
-    Dim K As Single = CSng(10 ^ Round(Log10(Xmin)))
+    ' Starts at the power of ten at or below Xmin. For example, Xmin 0.3 or 0.5 gives K = 0.1,
+    ' and lines below Xmin are skipped by the bounds test.
+    Dim K As Single = CSng(10 ^ Floor(Log10(Xmin)))
     While K <= Xmax
       For J As Single = 1 To 9 Step 0.5
         Dim V As Single = CSng(Round(1000.0F * K * J) / 1000)     'to eliminate 5.733*e-9
@@ -471,7 +474,7 @@ Public Class Chart
       If Ymax > 10000 Then Ymax = 10000
     End If
     Dim F As Single
-    Dim K As Single = CSng(10 ^ Round(Log10(Ymin)))
+    Dim K As Single = CSng(10 ^ Floor(Log10(Ymin)))
     While K <= Ymax
       For J As Single = 1 To 9 Step 0.5
         Dim V As Single = CSng(Round(1000.0F * K * J) / 1000)  'to eliminate 5.733*e-9
@@ -494,9 +497,9 @@ Public Class Chart
             End If
           Else
             If J Mod 5 = 0.0 Then
-              g.DrawLine(Pen_Scale2, BorderLeft, Y, wpix + 1, Y)
+              g.DrawLine(Pen_Scale2, BorderLeft, Y, wpix - BorderRight, Y)
             ElseIf CInt(J) = J Then
-              g.DrawLine(Pen_Scale3, BorderLeft, Y, wpix + 1, Y)
+              g.DrawLine(Pen_Scale3, BorderLeft, Y, wpix - BorderRight, Y)
             End If
           End If
         End If

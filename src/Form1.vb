@@ -1495,6 +1495,7 @@ Public Class Form1
 
             End Select
             ChartDay = 0
+            ChartDayInteger = 0
         End If
 
         Dim d As String = LinesGlobalConfirmed(0)
@@ -1659,6 +1660,7 @@ Public Class Form1
 
             End Select
             ChartDay = 0
+            ChartDayInteger = 0
         End If
 
         ' Keeps the earliest day within the file. For example, 2101 elements give 2101 \ 21 = 100

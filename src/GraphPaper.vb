@@ -225,8 +225,8 @@ Public Class GraphPaper
     '------------------------------------------------
 
     Friend Sub UpdateTimeGraph()
-        ' Static keeps the last drawn sample index between calls.
-        Static LastIndex As Integer
+        ' The last drawn sample index, -1 until the first sample of this redraw is drawn.
+        Dim LastIndex As Integer = -1
         Dim Index As Integer
         Dim sample1 As Integer
         Dim SamplePos As Single
@@ -263,11 +263,13 @@ Public Class GraphPaper
 
         If ScaleMin >= ScaleMax Then
             g.DrawString(" INVALID PARAMS", Font_Scale, Brushes.Black, 24, 24)
+            g.Dispose()
             Exit Sub
         End If
 
         If (DataArray1 Is Nothing) Then
             g.DrawString(" FILE NOT FOUND", Font_Scale, Brushes.Black, 24, 24)
+            g.Dispose()
             PB_TimeGraph.Refresh()
             Exit Sub
         End If
@@ -295,10 +297,9 @@ Public Class GraphPaper
 
         Dim ValueAtScale As Single
         Dim yScale As Single
-        ' Starts at the power of ten nearest ScaleMin, which may lie below it. Example: ScaleMin 4
-        ' starts at 10, ScaleMin 3 starts at 1. Lines below the plot are filtered by the bottom
-        ' check.
-        ValueAtScale = CType(10.0 ^ Math.Round(Math.Log10(ScaleMin)), Single)
+        ' Starts at the power of ten at or below ScaleMin. Example: ScaleMin 4 and ScaleMin 3 both
+        ' start at 1. Lines below the plot are filtered by the bottom check.
+        ValueAtScale = CType(10.0 ^ Math.Floor(Math.Log10(ScaleMin)), Single)
         Do While ValueAtScale <= ScaleMax
             Dim mult As Single = 1
             Do
@@ -529,6 +530,7 @@ Public Class GraphPaper
             DrawHilightedString(g, Line4 & DataSample.V3.ToString("0.0", GCI) & "%", Brush_Trace3, wpix + 6, 22, HorizontalAlignment.Right)
         End If
 
+        g.Dispose()
         PB_TimeGraph.Invalidate()
     End Sub
 

@@ -67,7 +67,7 @@ Module Module_Utils
                 Return i
             End If
         Next
-        Return Nothing
+        Return -1
     End Function
 
     Friend Function RemoveLastLineFeed(ByVal str As String) As String
@@ -171,7 +171,8 @@ Module Module_Utils
     Private Function SortLinesArray_ByField_1_Comparer(x As String, y As String) As Integer
         Dim m1() As String = x.Split(","c)
         Dim m2() As String = y.Split(","c)
-        If m1.Length < 2 Then Return -1
+        ' Lines with fewer than two fields, such as a blank last line, sort after all the others.
+        If m1.Length < 2 Then Return If(m2.Length < 2, 0, 1)
         If m2.Length < 2 Then Return -1
         If m1(1) = m2(1) Then Return 0
         If m1(1) > m2(1) Then Return 1
@@ -191,7 +192,9 @@ Module Module_Utils
                 .Image.Width <> .ClientSize.Width OrElse _
                 .Image.Height <> .ClientSize.Height Then
 
+                Dim oldImage As Image = .Image
                 .Image = New Bitmap(.ClientRectangle.Width, .ClientRectangle.Height, Imaging.PixelFormat.Format24bppRgb)
+                If oldImage IsNot Nothing Then oldImage.Dispose()
             End If
         End With
     End Sub
@@ -220,7 +223,8 @@ Module Module_Utils
                 If splitted.Length = 2 Then
                     ' Val reads only a leading number with a period as the decimal mark, and gives
                     ' 0 for text.
-                    PopulationData.Add(splitted(0).Trim.ToLower, Val(splitted(1).Trim))
+                    ' A name listed again takes the later value.
+                    PopulationData(splitted(0).Trim.ToLower) = Val(splitted(1).Trim)
                 End If
             Next
         End If

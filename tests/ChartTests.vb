@@ -57,6 +57,17 @@ Public Class ChartTests
                        Assert.Equal(Enumerable.Range(-15, 16), ChartArray1.ChartList.Select(Function(i) i.TraceDay).Distinct.OrderBy(Function(d) d))
                        CheckWorldPoints(origin, conf, deaths, 0)
                    Next
+                   ' A locked log scale from 4% to 100%: the lines between 4% and 10% get their labels too.
+                   f.cmb_DataOrigin.SelectedIndex = 2
+                   f.chk_LockScales.Checked = True
+                   Chart1.Ymin = 4 : Chart1.Ymax = 100
+                   Chart1.UpdateChart()
+                   Dim img = CType(f.pbox_Graph.Image, Bitmap)
+                   Dim y5 = CInt(8 + (img.Height - 48) * (1 - Math.Log(4 / 5) / Math.Log(4 / 100)))
+                   Dim labelled = From x In Enumerable.Range(34, 20), y In Enumerable.Range(y5 - 6, 13)
+                                  Where img.GetPixel(x, y).ToArgb <> Color.FromArgb(250, 240, 210).ToArgb
+                   Assert.NotEmpty(labelled)
+                   f.chk_LockScales.Checked = False
                End Sub)
     End Sub
 
@@ -118,10 +129,12 @@ Public Class ChartTests
                End Sub)
     End Sub
 
-    ' Presses on the dot of the first current-day point, then hides it with the context menu's
-    ' first item and brings all back with the second.
+    ' Presses on the dot of the first current-day point some days back, then hides it with the
+    ' context menu's first item, which shows the latest day again, and brings all back with the second.
     Private Shared Sub PressHideAndShowAll(disabled As Func(Of List(Of String)))
         Dim f = Ui.Form
+        Dim latest = Chart1.DayCaption
+        Wheel(-120 * 3)
         Dim target = ChartArray1.ChartList.First(Function(i) i.TraceDay = 0).RegionName
         Dim spot As Point = Nothing
         For x = 0 To f.pbox_Graph.ClientSize.Width Step 3
@@ -136,6 +149,7 @@ Public Class ChartTests
         f.MenuStrip1_HideSelectedNation.PerformClick()
         f.MenuStrip1.Close()
         Assert.Equal({target}, disabled())
+        Assert.Equal(latest, Chart1.DayCaption)
         Assert.DoesNotContain(target, ChartArray1.ChartList.Select(Function(i) i.RegionName))
         f.MenuStrip1.Show(f.pbox_Graph, New Point(5, 5))
         Assert.True(f.MenuStrip1_ShowAllNations.Enabled)

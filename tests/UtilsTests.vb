@@ -40,9 +40,10 @@ Public Class UtilsTests
     Sub PopulationFileOverridesTheBuiltInTable()
         Dim file = Application.StartupPath & "\Population.txt"
         Try
-            IO.File.WriteAllLines(file, {"ITALY, 1000", "Spain", "France,1,2", ""})
+            IO.File.WriteAllLines(file, {"ITALY, 1000", "Spain", "France,1,2", "", "Peru,5", " peru ,7"})
             LoadPopulationData()
             Assert.Equal(1000.0F, Abitanti("Italy"))
+            Assert.Equal(7.0F, Abitanti("Peru"))
             Assert.Equal(46_736_776.0F, Abitanti("spain"))
             Assert.Equal(65_129_728.0F, Abitanti("France"))
         Finally
@@ -73,10 +74,16 @@ Public Class UtilsTests
     End Sub
 
     <Fact>
+    Sub ColumnIsFoundByItsHeaderNameAndMissingGivesMinusOne()
+        Assert.Equal({0, 2, -1}, {FindIndex("data,stato,deceduti", "data"), FindIndex("data,stato,deceduti", "deceduti"), FindIndex("data,stato", "deceduti")})
+    End Sub
+
+    <Fact>
     Sub LinesSortByTheirSecondFieldAsText()
-        Dim lines = {"x,9", "y,10", "z,b", "w,a"}
+        ' A blank line, as after the last line of a file, goes last.
+        Dim lines = {"x,9", "", "y,10", "z,b", "w,a"}
         SortLinesArray_ByField_1(lines)
-        Assert.Equal({"y,10", "x,9", "w,a", "z,b"}, lines)
+        Assert.Equal({"y,10", "x,9", "w,a", "z,b", ""}, lines)
     End Sub
 
     <Fact>
