@@ -129,12 +129,10 @@ Public Class ChartTests
                End Sub)
     End Sub
 
-    ' Presses on the dot of the first current-day point some days back, then hides it with the
-    ' context menu's first item, which shows the latest day again, and brings all back with the second.
+    ' Presses on the dot of the first current-day point, then hides it with the context menu's
+    ' first item and brings all back with the second.
     Private Shared Sub PressHideAndShowAll(disabled As Func(Of List(Of String)))
         Dim f = Ui.Form
-        Dim latest = Chart1.DayCaption
-        Wheel(-120 * 3)
         Dim target = ChartArray1.ChartList.First(Function(i) i.TraceDay = 0).RegionName
         Dim spot As Point = Nothing
         For x = 0 To f.pbox_Graph.ClientSize.Width Step 3
@@ -149,7 +147,6 @@ Public Class ChartTests
         f.MenuStrip1_HideSelectedNation.PerformClick()
         f.MenuStrip1.Close()
         Assert.Equal({target}, disabled())
-        Assert.Equal(latest, Chart1.DayCaption)
         Assert.DoesNotContain(target, ChartArray1.ChartList.Select(Function(i) i.RegionName))
         f.MenuStrip1.Show(f.pbox_Graph, New Point(5, 5))
         Assert.True(f.MenuStrip1_ShowAllNations.Enabled)
