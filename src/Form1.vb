@@ -259,7 +259,7 @@ Public Class Form1
     Private Sub MenuStrip1_HideSelectedNation_Click(sender As Object, e As EventArgs) Handles MenuStrip1_HideSelectedNation.Click
 
         If SelectedRegName = "" Then Exit Sub
-        If DataOriginIsCharNations() Then
+        If DataOriginIsChartNations() Then
             DisabledNations.Add(SelectedRegName)
         Else
             DisabledItalianRegions.Add(SelectedRegName)
@@ -270,7 +270,7 @@ Public Class Form1
     End Sub
 
     Private Sub MenuStrip1_ShowAllNations_Click(sender As Object, e As EventArgs) Handles MenuStrip1_ShowAllNations.Click
-        If DataOriginIsCharNations() Then
+        If DataOriginIsChartNations() Then
             DisabledNations.Clear()
         Else
             DisabledItalianRegions.Clear()
@@ -288,7 +288,7 @@ Public Class Form1
         End If
         MenuStrip1_HideSelectedNation.Enabled = Not (SelectedRegName = "")
 
-        If DataOriginIsCharNations() Then
+        If DataOriginIsChartNations() Then
             MenuStrip1_HideSelectedNation.Text = "Disable the selected nation"
             MenuStrip1_ShowAllNations.Text = "Enable all the nations"
             MenuStrip1_ShowAllNations.Enabled = DisabledNations.Count > 0
@@ -340,7 +340,7 @@ Public Class Form1
     ''' On KeyDown the caret has not moved yet, so the graph follows the old line and then the new
     ''' one on KeyUp.
     ''' </summary>
-    Private Sub TextBox1_KeyDownUp(sender As Object, e As KeyEventArgs) Handles txt_DataList.KeyUp, txt_DataList.KeyDown
+    Private Sub txt_DataList_KeyDownUp(sender As Object, e As KeyEventArgs) Handles txt_DataList.KeyUp, txt_DataList.KeyDown
         If e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             Dim row As Integer = txt_DataList.GetLineFromCharIndex(txt_DataList.SelectionStart)
             DecodeDateAndMoveGraphPaper(row)
@@ -365,7 +365,7 @@ Public Class Form1
         s = Strings.Left(s, 10)
         Dim D As Date
         ' On failure D keeps its default value, which the caller tests with d <> Nothing.
-        Dim OK As Boolean = Date.TryParseExact(s, "yyyy/MM/dd", Nothing, Globalization.DateTimeStyles.None, D)
+        Date.TryParseExact(s, "yyyy/MM/dd", Nothing, Globalization.DateTimeStyles.None, D)
         Return D
     End Function
 
@@ -499,7 +499,7 @@ Public Class Form1
     Private Sub ShowHideControls()
         cmb_DataOrigin.Visible = True
         If DataTypeIsChart() Then
-            If DataOriginIsCharNations() Then
+            If DataOriginIsChartNations() Then
                 numeric_NumNations.Parent = Me
                 lbl_NumNations.Parent = Me
                 lbl_NumNations.ForeColor = Color.FromArgb(80, 80, 80)
@@ -532,7 +532,7 @@ Public Class Form1
     ''' True only for the three world chart origins. Otherwise the hide and show actions apply to
     ''' Italian regions.
     ''' </summary>
-    Private Function DataOriginIsCharNations() As Boolean
+    Private Function DataOriginIsChartNations() As Boolean
         If SelectedDataOrigin = DataOrigin.Confirmed_and_Deaths Or SelectedDataOrigin = DataOrigin.Confirmed_and_Incr Or SelectedDataOrigin = DataOrigin.Deaths_and_Increments Then
             Return True
         Else
@@ -610,8 +610,8 @@ Public Class Form1
         EventsAreEnabled = False
         cmb_DataOrigin.Text = SelectedDataOrigin.ToString.Replace("_", " ")
         If cmb_DataOrigin.Text = "" Then
-            ' Index 2 is Confirmed_and_Incr in the enum order.
-            cmb_DataOrigin.SelectedIndex = 2
+            ' The combo lists the origins in the enum order.
+            cmb_DataOrigin.SelectedIndex = DataOrigin.Confirmed_and_Incr
             SelectedDataOrigin = DirectCast(cmb_DataOrigin.SelectedIndex, DataOrigin)
         End If
         cmb_Regions.Sorted = chk_Sorted.Checked  ' cmb.Sorted disturba quando aggiunge/togliee
@@ -1145,7 +1145,7 @@ Public Class Form1
         Dim DeltaSample As Double
         Dim VariationPercent As String
         Dim sv As String
-        Dim MaxDeltaSample As Double = Double.MaxValue
+        Dim SmoothedDeltaSample As Double = Double.MaxValue
 
         ' ----------------------------------------------------- Init
         ShowGraphicTitle()
@@ -1213,10 +1213,10 @@ Public Class Form1
 
             ' ------------------------------------------------ DataList
             sumMorti = Val(nLinesDeath(i))
-            Dim CurNameAndLast8 As String = ""
+            Dim DeathsPercentText As String = ""
             ' Double division does not throw. A zero confirmed count shows NaN or Infinity.
             Perc = (sumMorti * 100) / Val(nLinesConf(i))
-            CurNameAndLast8 &= "   Deaths versus total cases: " & Perc.ToString("0.0", GCI) & "%"
+            DeathsPercentText &= "   Deaths versus total cases: " & Perc.ToString("0.0", GCI) & "%"
 
             If Not chk_OriginalData.Checked Then
                 ' Same rule as the Italian list: the line must start with yyyy-MM-dd so that
@@ -1224,16 +1224,16 @@ Public Class Form1
                 txt_DataList.Text &= dt.ToString("yyyy-MM-dd") & " " & DayFromDateString_ENG(d) & "  " _
                                   & StrVoice & "  " _
                                   & SelectedDataType & ":" & sumTotale.ToString("0").PadLeft(8) _
-                                  & "    Variation:" & sv.PadLeft(8) & VariationPercent.PadLeft(9) & CurNameAndLast8 & vbCrLf
+                                  & "    Variation:" & sv.PadLeft(8) & VariationPercent.PadLeft(9) & DeathsPercentText & vbCrLf
             End If
 
             ' ----------------------------------------------------- GraphPaper
-            If MaxDeltaSample = Double.MaxValue Then MaxDeltaSample = DeltaSample
+            If SmoothedDeltaSample = Double.MaxValue Then SmoothedDeltaSample = DeltaSample
             ' Smooths the delta with factor 1/3. For example, 300 smoothed and a new delta of 600
             ' give 400. Double.MaxValue marks that the first delta has not yet been used as the
             ' seed.
-            MaxDeltaSample = MaxDeltaSample + (DeltaSample - MaxDeltaSample) / 3
-            DataArray1.AddElement(sumTotale, MaxDeltaSample, Perc, dt)
+            SmoothedDeltaSample = SmoothedDeltaSample + (DeltaSample - SmoothedDeltaSample) / 3
+            DataArray1.AddElement(sumTotale, SmoothedDeltaSample, Perc, dt)
         Next
 
         ' ----------------------------------------------------- Completa visualizzazione
@@ -1307,7 +1307,7 @@ Public Class Form1
         Dim DeltaSample As Double
         Dim VariationPercent As String
         Dim sv As String
-        Dim MaxDeltaSample As Double = Double.MaxValue
+        Dim SmoothedDeltaSample As Double = Double.MaxValue
 
         ' ----------------------------------------------------- Init
         Dim lines() As String = {""}
@@ -1325,15 +1325,14 @@ Public Class Form1
         End Select
 
         ' ----------------------------------------------------- Trova colonne giuste
-        Dim DataIndex As Integer
-        Dim DenomRegioneIndex As Integer
+        Dim TotaleCasiIndex As Integer
+        Dim DataTypeIndex As Integer
         Dim DecedutiIndex As Integer
-        DataIndex = FindIndex(lines(0), "totale_casi")
+        TotaleCasiIndex = FindIndex(lines(0), "totale_casi")
         DecedutiIndex = FindIndex(lines(0), "deceduti")
-        ' DenomRegioneIndex is the column of the selected data type, not the region name. The
-        ' display text maps back to the header name by changing spaces to underscores and lowering
-        ' case.
-        DenomRegioneIndex = FindIndex(lines(0), SelectedDataType.Replace(" ", "_").ToLower)
+        ' The display text maps back to the header name by changing spaces to underscores and
+        ' lowering case.
+        DataTypeIndex = FindIndex(lines(0), SelectedDataType.Replace(" ", "_").ToLower)
 
         ' ----------------------------------------------------- Init
         If chk_OriginalData.Checked = False Then txt_DataList.Text = ""
@@ -1349,7 +1348,7 @@ Public Class Form1
             nwordcur = lines(i).Split(",")
 
             If nwordcur.Length < 5 Then Continue For
-            If nwordcur.Length < DenomRegioneIndex Then Continue For
+            If nwordcur.Length < DataTypeIndex Then Continue For
 
             ' Region and province are matched by position (fields 3 and 5), not by header name.
             If SelectedRegion <> "" AndAlso nwordcur(3) <> SelectedRegion Then Continue For
@@ -1374,7 +1373,7 @@ Public Class Form1
             Dim varPerc As Double
 
             ' Decodifica Totale e variazione RispettoAlGiornoPrima
-            sumTotale = Val(nwordcur(DenomRegioneIndex))
+            sumTotale = Val(nwordcur(DataTypeIndex))
             DeltaSample = (sumTotale - oldsample)
             sv = DeltaSample.ToString("+0;-0", GCI)
 
@@ -1388,12 +1387,12 @@ Public Class Form1
             oldsample = sumTotale : oldvar = DeltaSample
 
             ' ------------------------------------------------ DataList
-            Dim CurNameAndLast8 As String = ""
+            Dim DeathsPercentText As String = ""
             ' Province rows do not take the deaths ratio, so Perc stays 0 for them.
             If SelectedDataOrigin <> DataOrigin.Province Then
                 sumMorti = Val(nwordcur(DecedutiIndex))
-                Perc = (sumMorti * 100) / Val(nwordcur(DataIndex))
-                CurNameAndLast8 &= "   Decessi su totale casi: " & Perc.ToString("0.0", GCI) & "%"
+                Perc = (sumMorti * 100) / Val(nwordcur(TotaleCasiIndex))
+                DeathsPercentText &= "   Decessi su totale casi: " & Perc.ToString("0.0", GCI) & "%"
             End If
 
             If Not chk_OriginalData.Checked Then
@@ -1402,16 +1401,16 @@ Public Class Form1
                 txt_DataList.Text &= d & " " & DayFromDateString_ITA(d) & "  " _
                                   & StrVoice & " " _
                                   & SelectedDataType & ":" & sumTotale.ToString("0").PadLeft(7) _
-                                  & "   Variazione:" & sv.PadLeft(8) & VariationPercent.PadLeft(9) & CurNameAndLast8 & vbCrLf
+                                  & "   Variazione:" & sv.PadLeft(8) & VariationPercent.PadLeft(9) & DeathsPercentText & vbCrLf
             End If
 
             ' ----------------------------------------------------- GraphPaper
-            If MaxDeltaSample = Double.MaxValue Then MaxDeltaSample = DeltaSample
-            MaxDeltaSample = MaxDeltaSample + (DeltaSample - MaxDeltaSample) / 3
+            If SmoothedDeltaSample = Double.MaxValue Then SmoothedDeltaSample = DeltaSample
+            SmoothedDeltaSample = SmoothedDeltaSample + (DeltaSample - SmoothedDeltaSample) / 3
 
             ' The list lines and the graph points use the same date d, so selecting a list line
             ' can find its point.
-            DataArray1.AddElement(sumTotale, MaxDeltaSample, Perc, Date.Parse(d))
+            DataArray1.AddElement(sumTotale, SmoothedDeltaSample, Perc, Date.Parse(d))
 
         Next
 
@@ -1525,12 +1524,11 @@ Public Class Form1
         Dim nwordcur() As String
         Dim conferma As Single
         Dim confPrecedente As Single
-        Dim confIncrement As Single
+        Dim confPerThousand As Single
         Dim NationDeathLine As String
         Dim VoicePrimary As String
-        Dim Percent As Single
+        Dim PercMorti As Single
         Dim IncrementoInPercento As Single
-        Dim incrementoMortIMortT As Single
 
         ' Takes the first NumNations entries, ordered by largest latest total. Disabled nations
         ' are skipped, not replaced, so fewer points are drawn.
@@ -1546,29 +1544,29 @@ Public Class Form1
             ' The last field is the latest day, and ChartDayInteger (never positive) moves back
             ' from it one column per day.
             conferma = Val(nwordcur(nwordcur.Length - 1 + ChartDayInteger))
-            confIncrement = 1000 * conferma / Abitanti(nwordcur(1))
+            confPerThousand = 1000 * conferma / Abitanti(nwordcur(1))
             ' Seven columns before the current one gives the total one week earlier.
             confPrecedente = Val(nwordcur(nwordcur.Length - 8 + ChartDayInteger))
 
             NationDeathLine = GetNationLineByName(NationLinesDeathsSorted, nwordcur(1))
             nwordcur = NationDeathLine.Split(",")
-            Percent = (100 * Val(nwordcur(nwordcur.Length - 1 + ChartDayInteger))) / conferma
+            PercMorti = (100 * Val(nwordcur(nwordcur.Length - 1 + ChartDayInteger))) / conferma
 
             Select Case SelectedDataOrigin
 
                 Case DataOrigin.Confirmed_and_Deaths
-                    ChartArray1.AddItem(VoicePrimary, confIncrement, Percent, TraceDay)
+                    ChartArray1.AddItem(VoicePrimary, confPerThousand, PercMorti, TraceDay)
 
                 Case DataOrigin.Confirmed_and_Incr
                     ' Weekly growth in percent. For example, 1100 now against 1000 a week ago
                     ' gives 10%. The arithmetic is Single, so a zero total gives Infinity or NaN
                     ' rather than an exception.
                     IncrementoInPercento = 100 * ((conferma / confPrecedente) - 1)
-                    ChartArray1.AddItem(VoicePrimary, confIncrement, IncrementoInPercento, TraceDay)
+                    ChartArray1.AddItem(VoicePrimary, confPerThousand, IncrementoInPercento, TraceDay)
 
                 Case DataOrigin.Deaths_and_Increments
-                    incrementoMortIMortT = 100 * ((conferma / confPrecedente) - 1)
-                    ChartArray1.AddItem(VoicePrimary, Percent, incrementoMortIMortT, TraceDay)
+                    IncrementoInPercento = 100 * ((conferma / confPrecedente) - 1)
+                    ChartArray1.AddItem(VoicePrimary, PercMorti, IncrementoInPercento, TraceDay)
             End Select
 
         Next
@@ -1705,11 +1703,10 @@ Public Class Form1
         Dim ii As Integer
         Dim Name As String
         Dim conferma As Single
-        Dim confIncrement As Single
+        Dim confPerThousand As Single
         Dim confPrecedente As Single
         Dim PercMorti As Single
         Dim IncrementoInPercento As Single
-        Dim incrementoMortIMortT As Single
 
         For k As Integer = i - 21 To i - 1
 
@@ -1720,7 +1717,7 @@ Public Class Form1
             Name = nwordcur(Index_DenomRegione)
             If DisabledItalianRegions.Contains(Name) Then Continue For
             conferma = Val(nwordcur(Index_TotaleCasi))
-            confIncrement = 1000 * conferma / Abitanti(nwordcur(Index_DenomRegione))
+            confPerThousand = 1000 * conferma / Abitanti(nwordcur(Index_DenomRegione))
             PercMorti = (100 * Val(nwordcur(Index_Deceduti))) / conferma
 
             ' k - 147 steps back seven days of 21 rows (7 × 21 = 147), so ii is the row for the
@@ -1739,15 +1736,15 @@ Public Class Form1
                 Select Case SelectedDataOrigin
 
                     Case Form1.DataOrigin.Casi_e_Decessi
-                        ChartArray1.AddItem(nwordcur(Index_DenomRegione), confIncrement, PercMorti, TraceDay)
+                        ChartArray1.AddItem(nwordcur(Index_DenomRegione), confPerThousand, PercMorti, TraceDay)
 
                     Case Form1.DataOrigin.Casi_e_Incrementi
                         IncrementoInPercento = 100 * ((conferma / confPrecedente) - 1)
-                        ChartArray1.AddItem(nwordcur(Index_DenomRegione), confIncrement, IncrementoInPercento, TraceDay)
+                        ChartArray1.AddItem(nwordcur(Index_DenomRegione), confPerThousand, IncrementoInPercento, TraceDay)
 
                     Case Form1.DataOrigin.Decessi_e_Incrementi
-                        incrementoMortIMortT = 100 * ((conferma / confPrecedente) - 1)
-                        ChartArray1.AddItem(nwordcur(Index_DenomRegione), PercMorti, incrementoMortIMortT, TraceDay)
+                        IncrementoInPercento = 100 * ((conferma / confPrecedente) - 1)
+                        ChartArray1.AddItem(nwordcur(Index_DenomRegione), PercMorti, IncrementoInPercento, TraceDay)
 
                 End Select
 
