@@ -18,9 +18,9 @@ Public Class GraphPaper
     Dim Pen_Scale3 As Pen = New Pen(Color.FromArgb(220, 220, 220))               ' x2 and x5
 
     Dim Pen_CenterDivision As Pen = New Pen(Color.FromArgb(255, 255, 255, 100), 11) ' White division in the center
-    Dim Pen_Hours As Pen = New Pen(Color.FromArgb(180, 100, 100), 5)     ' Brustered red
-    Dim Pen_Minutes As Pen = New Pen(Color.FromArgb(120, 180, 120), 3)     ' New green
-    Dim Pen_Seconds As Pen = New Pen(Color.FromArgb(150, 150, 220))     ' Light blue
+    Dim Pen_Years As Pen = New Pen(Color.FromArgb(180, 100, 100), 5)     ' Brustered red
+    Dim Pen_Months As Pen = New Pen(Color.FromArgb(120, 180, 120), 3)     ' New green
+    Dim Pen_Days As Pen = New Pen(Color.FromArgb(150, 150, 220))     ' Light blue
     Dim Pen_TimeGap As Pen = New Pen(Color.FromArgb(150, 150, 150), 20) ' Gray for times without samples
 
     Dim Pen_Trace1 As Pen = New Pen(Color.FromArgb(60, 60, 180), 4)
@@ -219,8 +219,7 @@ Public Class GraphPaper
         Dim hht As Double = hpix - BorderDown - BorderUp
         ' This is the inverse of ValueToLogY. The log of the value is interpolated between
         ' ScaleMin at Y = hpix - BorderDown and ScaleMax at Y = BorderUp.
-        Dim V As Double = Math.E ^ (((hpix - BorderDown - Y) * Math.Log(ScaleMax) + (Y - BorderUp) * Math.Log(ScaleMin)) / hht)
-        Return V
+        Return Math.E ^ (((hpix - BorderDown - Y) * Math.Log(ScaleMax) + (Y - BorderUp) * Math.Log(ScaleMin)) / hht)
     End Function
     '------------------------------------------------
 
@@ -228,12 +227,12 @@ Public Class GraphPaper
         ' The last drawn sample index, -1 until the first sample of this redraw is drawn.
         Dim LastIndex As Integer = -1
         Dim Index As Integer
-        Dim sample1 As Integer
+        Dim SampleIndex As Integer
         Dim SamplePos As Single
         Dim CurrentTime As Date = Date.MinValue
-        Dim V1 As Single
-        Dim V2 As Single
-        Dim V3 As Single
+        Dim Y1 As Single
+        Dim Y2 As Single
+        Dim Y3 As Single
         Dim DataSample As DataArray.DataSample
         Dim Line1 As String = ""
         Dim Line2 As String = ""
@@ -246,7 +245,7 @@ Public Class GraphPaper
         If PB_TimeGraph.Image Is Nothing Then Exit Sub
 
         ' Becomes 3 once any plotted sample has V3 > 0, which enables the fourth label.
-        Dim Divider As Integer = 2
+        Dim LabelledTraces As Integer = 2
         hpix = PB_TimeGraph.Image.Height
         wpix = PB_TimeGraph.Image.Width
 
@@ -286,7 +285,6 @@ Public Class GraphPaper
         ' ScaleHorizontal samples per pixel from the centre. Example: Index 100, scale 0.5, 198
         ' pixels to the centre gives 100 - 99 = 1.
         SamplePos = Index - ScaleHorizontal * (GraphLeft - BorderLeft - DeltaIndex)
-        DataSample = DataArray1.GetElement(Index)
         ' Rounds the start to a whole multiple of ScaleHorizontal. Each pixel then adds exactly
         ' one ScaleHorizontal, so every sample position stays on that grid whenever the view is
         ' panned.
@@ -350,8 +348,6 @@ Public Class GraphPaper
         ' draw TRACES
         '---------------------------------------------------------------------
 
-        Dim centertrace = CInt(wpix / 2) - 1                          ' center of the trace
-
         g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality   ' Smooth
 
         ' === PLOT TRACE VARIABLES ===
@@ -368,36 +364,36 @@ Public Class GraphPaper
         ' Runs 1/ScaleHorizontal pixels past the right edge so the last segment still reaches the
         ' edge when samples are wide. Example: scale 0.1 adds 10 pixels.
         For xSample = x1 To wpix + CInt(1 / ScaleHorizontal)   'sample loop horizontal
-            Dim yValue As Single
-            Dim yLog1 As Single
-            Dim yLog2 As Single
+            Dim Value1 As Single
+            Dim Value2 As Single
+            Dim Value3 As Single
 
             ' --------------------------------------
             ' Seek the sample to put in the X pixel
             ' --------------------------------------
             SamplePos += ScaleHorizontal
-            sample1 = CInt(SamplePos - 0.5)
+            SampleIndex = CInt(SamplePos - 0.5)
             ' Pixels before the first entry stay empty.
-            If sample1 < 0 Then Continue For
+            If SampleIndex < 0 Then Continue For
             ' Past the last entry the same sample repeats, and the skip for repeats ends the trace
             ' there.
-            If sample1 > DataArray1.GetNumEntries - 1 Then
-                sample1 = DataArray1.GetNumEntries - 1
+            If SampleIndex > DataArray1.GetNumEntries - 1 Then
+                SampleIndex = DataArray1.GetNumEntries - 1
             End If
 
-            Dim Sample As DataArray.DataSample = DataArray1.GetElement(sample1)
+            Dim Sample As DataArray.DataSample = DataArray1.GetElement(SampleIndex)
 
-            yValue = Sample.V1                              ' get sample value CH1 from sample array 
-            yLog1 = Sample.V2                               ' get sample value CH2 from sample array 
-            yLog2 = Sample.V3                               ' get sample value CH3 from sample array 
+            Value1 = Sample.V1                              ' get sample value CH1 from sample array 
+            Value2 = Sample.V2                              ' get sample value CH2 from sample array 
+            Value3 = Sample.V3                              ' get sample value CH3 from sample array 
 
-            If yLog2 > 0 Then Divider = 3
+            If Value3 > 0 Then LabelledTraces = 3
 
             ' Values below the floor are pinned to ScaleMin. The segment test below then omits
             ' lines where both ends are pinned.
-            If yValue < ScaleMin Then yValue = ScaleMin         ' non visualized here
-            If yLog1 < ScaleMin Then yLog1 = ScaleMin
-            If yLog2 < ScaleMin Then yLog2 = ScaleMin
+            If Value1 < ScaleMin Then Value1 = ScaleMin         ' non visualized here
+            If Value2 < ScaleMin Then Value2 = ScaleMin
+            If Value3 < ScaleMin Then Value3 = ScaleMin
 
             ' --------------------------------------
             ' Check time changes and draw time divisions
@@ -412,13 +408,13 @@ Public Class GraphPaper
                 ' marked, plus day marks at the finer end. Below 0.05 every day is marked.
                 If ScaleHorizontal > 1 Then
                     If Sample.Time.Year <> CurrentTime.Year Then
-                        g.DrawLine(Pen_Hours, xSample, TickTop, xSample, hpix - BorderDown)
+                        g.DrawLine(Pen_Years, xSample, TickTop, xSample, hpix - BorderDown)
                         ' "yyy" prints at least three year digits.
                         g.DrawString(Sample.Time.ToString("yyy"), Font_Scale, Brush_Text, xSample - 9, LabelPos)
                     End If
                 ElseIf ScaleHorizontal > 0.05 Then
                     If Sample.Time.Month <> CurrentTime.Month Then
-                        g.DrawLine(Pen_Minutes, xSample, TickTop, xSample, hpix - BorderDown)
+                        g.DrawLine(Pen_Months, xSample, TickTop, xSample, hpix - BorderDown)
                         g.DrawString(Sample.Time.ToString("MMM"), Font_Scale, Brush_Text, xSample - 7, LabelPos)
                     End If
 
@@ -426,7 +422,7 @@ Public Class GraphPaper
                         ' Day 1 is left to the month label.
                         If Sample.Time.Day <> 1 Then
                             If Sample.Time.Day \ 5 <> CurrentTime.Day \ 5 Then
-                                g.DrawLine(Pen_Seconds, xSample, TickTop, xSample, hpix - BorderDown)
+                                g.DrawLine(Pen_Days, xSample, TickTop, xSample, hpix - BorderDown)
                                 g.DrawString(Sample.Time.Day.ToString.PadLeft(2), Font_Scale, Brush_Text, xSample - 8, LabelPos)
                             End If
                         End If
@@ -434,14 +430,14 @@ Public Class GraphPaper
                         ' With daily samples, only the 10th and 20th get a tick.
                         If Sample.Time.Day <> 1 And Sample.Time.Day <> 30 Then
                             If Sample.Time.Day \ 10 <> CurrentTime.Day \ 10 Then
-                                g.DrawLine(Pen_Seconds, xSample, TickTop, xSample, hpix - BorderDown)
+                                g.DrawLine(Pen_Days, xSample, TickTop, xSample, hpix - BorderDown)
                                 g.DrawString(Sample.Time.Day.ToString.PadLeft(2), Font_Scale, Brush_Text, xSample - 8, LabelPos)
                             End If
                         End If
                     End If
                 Else
                     If Sample.Time.Day <> CurrentTime.Day Then
-                        g.DrawLine(Pen_Seconds, xSample, TickTop, xSample, hpix - BorderDown)
+                        g.DrawLine(Pen_Days, xSample, TickTop, xSample, hpix - BorderDown)
                         g.DrawString(Sample.Time.Day.ToString.PadLeft(2), Font_Scale, Brush_Text, xSample - 8, LabelPos)
                     End If
                 End If
@@ -454,15 +450,15 @@ Public Class GraphPaper
             ' --------------------------------------
 
             ' If the sample is the same as the last one, don't draw it again
-            If sample1 = LastIndex Then Continue For
-            LastIndex = sample1
+            If SampleIndex = LastIndex Then Continue For
+            LastIndex = SampleIndex
 
             ' --- CHANGE TO LOG SCALE, SKIP THIS SAMPLE IF LOG VALUE ISN"T POSSIBLE---
-            If yValue = -999 Or yLog1 = -999 Or yLog2 = -999 Then Continue For
+            If Value1 = -999 Or Value2 = -999 Or Value3 = -999 Then Continue For
 
-            V1 = ValueToLogY(yValue)
-            V2 = ValueToLogY(yLog1)
-            V3 = ValueToLogY(yLog2)
+            Y1 = ValueToLogY(Value1)
+            Y2 = ValueToLogY(Value2)
+            Y3 = ValueToLogY(Value3)
 
             ' ========================================================================
             ' - plot the TRACES
@@ -472,33 +468,33 @@ Public Class GraphPaper
                 If DrawPrevY1 < 9999 Then
                     ' A segment is drawn only if one end is above the floor, so runs at ScaleMin
                     ' leave no line along the bottom.
-                    If yValue > ScaleMin Or SavePrevV1 > ScaleMin Then
-                        g.DrawLine(Pen_Trace1, DrawPrevIndex, DrawPrevY1, xSample, V1)
+                    If Value1 > ScaleMin Or SavePrevV1 > ScaleMin Then
+                        g.DrawLine(Pen_Trace1, DrawPrevIndex, DrawPrevY1, xSample, Y1)
                     End If
                 End If
 
                 If DrawPrevY2 < 9999 Then
-                    If yLog1 > ScaleMin Or SavePrevV2 > ScaleMin Then
-                        g.DrawLine(Pen_Trace2, DrawPrevIndex, DrawPrevY2, xSample, V2)
+                    If Value2 > ScaleMin Or SavePrevV2 > ScaleMin Then
+                        g.DrawLine(Pen_Trace2, DrawPrevIndex, DrawPrevY2, xSample, Y2)
                     End If
                 End If
 
 
                 If DrawPrevY3 < 9999 Then
-                    If yLog2 > ScaleMin Or SavePrevV3 > ScaleMin Then
-                        g.DrawLine(Pen_Trace3, DrawPrevIndex, DrawPrevY3, xSample, V3)
+                    If Value3 > ScaleMin Or SavePrevV3 > ScaleMin Then
+                        g.DrawLine(Pen_Trace3, DrawPrevIndex, DrawPrevY3, xSample, Y3)
                     End If
                 End If
             End If
             DrawPrevIndex = xSample
 
             ' --- SAVE VALUES TO DRAW THE NEXT TRACE HERE---
-            DrawPrevY1 = V1
-            DrawPrevY2 = V2
-            DrawPrevY3 = V3
-            SavePrevV1 = yValue
-            SavePrevV2 = yLog1
-            SavePrevV3 = yLog2
+            DrawPrevY1 = Y1
+            DrawPrevY2 = Y2
+            DrawPrevY3 = Y3
+            SavePrevV1 = Value1
+            SavePrevV2 = Value2
+            SavePrevV3 = Value3
 
         Next   ' next horizonal sample --------------------------------------
 
@@ -525,7 +521,7 @@ Public Class GraphPaper
         DrawHilightedString(g, Line1, Brush_HilightText, GraphLeft, 0, HorizontalAlignment.Center)
         DrawHilightedString(g, Line2 & DataSample.V1.ToString("0", GCI), Brush_Trace1, BorderLeft + 8, 4)
         DrawHilightedString(g, Line3 & DataSample.V2.ToString("0", GCI), Brush_Trace2, wpix + 2, 4, HorizontalAlignment.Right)
-        If Divider = 3 Then
+        If LabelledTraces = 3 Then
             ' The percentage is only shown once some sample had V3 > 0.
             DrawHilightedString(g, Line4 & DataSample.V3.ToString("0.0", GCI) & "%", Brush_Trace3, wpix + 6, 22, HorizontalAlignment.Right)
         End If
