@@ -97,14 +97,12 @@ Public Class Chart
     value = (value - Ymin) / (Ymax - Ymin)
     ' Example: an image 248 pixels high gives a plot height of 200. With Ymin 0, Ymax 20 and value
     ' 5 the fraction is 0.25, so y = 248 - 40 - 50 = 158.
-    Dim y_ As Single = CSng(hpix - BorderDown - value * Height)
-    Return y_
+    Return CSng(hpix - BorderDown - value * Height)
   End Function
   Private Function LinYToValue(ByVal Y As Double) As Double
     Dim Height As Integer = hpix - BorderUp - BorderDown
     ' Inverse of ValueToLinY: Y = BorderUp gives Ymax, and Y = hpix - BorderDown gives Ymin.
-    Dim value As Double = (Ymax * (hpix - BorderDown - Y) + Ymin * (Y - BorderUp)) / Height
-    Return value
+    Return (Ymax * (hpix - BorderDown - Y) + Ymin * (Y - BorderUp)) / Height
   End Function
 
   '=======================================================================
@@ -215,7 +213,7 @@ Public Class Chart
     Dim dx, dy As Single
     Dim mindx As Single = Single.PositiveInfinity
     Dim mindy As Single = Single.PositiveInfinity
-    Dim bestx As New ChartArray.Item
+    Dim bestItem As New ChartArray.Item
     For Each it As ChartArray.Item In ChartModule.ChartArray1.ChartList
       ' Only current-day dots can be hit. A dot must lie within 10 pixels on both axes, and it
       ' replaces the best match only if it is closer on both axes. With no match, an empty Item is
@@ -224,11 +222,11 @@ Public Class Chart
         dx = Abs(x - ValueToX(it.ValueX))
         dy = Abs(y - ValueToY(it.ValueY))
         If dx < 10 And dy < 10 AndAlso dx < mindx And dy < mindy Then
-          mindx = dx : mindy = dy : bestx = it
+          mindx = dx : mindy = dy : bestItem = it
         End If
       End If
     Next
-    Return bestx
+    Return bestItem
   End Function
 
   '=======================================================================
@@ -282,8 +280,7 @@ Public Class Chart
       ' by the log mappings.
       If item.ValueX > 0.001 And item.ValueY > 0.001 Then
         Dim b As Integer = item.TraceDay * 6
-        ' Older trails get darker, 6 steps per day. Color.FromArgb throws for negative components,
-        ' so the blue part stays valid only for TraceDay up to 13.
+        ' TraceDay is 0 or less, so older trails get lighter, 6 steps per day.
         Dim traceBrush As New SolidBrush(Color.FromArgb(255, 120 - b, 80 - b))
         Dim brushTraces As Brush = traceBrush
         Dim brushNames As Brush = Brush_Names

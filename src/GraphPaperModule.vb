@@ -52,7 +52,7 @@ Module GraphPaperModule
       Dim interval1 As TimeSpan = TimeSpan.FromMilliseconds(millisec)
       ' TotalHours is floored rather than using Hours, so durations over a day still show every
       ' hour (for example "26h").
-      tStr = Math.Floor(interval1.TotalHours).ToString & "h " & Math.Floor(CDec(interval1.Minutes)).ToString & "m " & interval1.Seconds.ToString & "s"
+      tStr = Math.Floor(interval1.TotalHours).ToString & "h " & interval1.Minutes.ToString & "m " & interval1.Seconds.ToString & "s"
     ElseIf millisec >= 60 * 1000 Then
       Dim interval1 As TimeSpan = TimeSpan.FromMilliseconds(millisec)
       tStr = Math.Floor(interval1.TotalMinutes).ToString & "m " & interval1.Seconds.ToString & "s"

@@ -36,7 +36,7 @@ Module Module_Utils
     ' Queste virgole vengono poi rimpiazzate con uno spazio, per evitare
     ' problemi nello split della stringa
     Friend Function ReplaceCommaInsideQuotes(ByVal str As String) As String
-        Dim businessNomeAscii As String = ""
+        Dim result As String = ""
         Dim areInsideQuote As Boolean = False
         Dim c As Char
 
@@ -48,15 +48,15 @@ Module Module_Utils
                     areInsideQuote = Not areInsideQuote
                 Case ","c
                     If areInsideQuote Then
-                        businessNomeAscii &= " "
+                        result &= " "
                     Else
-                        businessNomeAscii &= ","
+                        result &= ","
                     End If
                 Case Else
-                    businessNomeAscii &= c
+                    result &= c
             End Select
         Next
-        Return businessNomeAscii
+        Return result
     End Function
 
     ' Trova l'indice del datatype specificato nella riga del file csv
